@@ -31,8 +31,10 @@ Module Program
         Do
             Console.Write("Command: ")
             Dim line As String = Console.ReadLine()
-            If line Is Nothing OrElse line.Trim().Equals("QUIT", StringComparison.OrdinalIgnoreCase) Then Exit Do
-            If line.Trim() <> "" Then _ui.Invoke(New Action(Of String)(AddressOf RunCommand), line.Trim())
+            If line Is Nothing Then Exit Do
+            line = line.Trim()
+            If line.Equals("QUIT", StringComparison.OrdinalIgnoreCase) Then Exit Do
+            If line <> "" Then _ui.Invoke(New Action(Of String)(AddressOf RunCommand), line)
         Loop
         _ui.Invoke(New MethodInvoker(AddressOf Application.ExitThread))
     End Sub
