@@ -41,7 +41,9 @@ Public Class HelpForm
         ' 定义方框大小
         Dim rect As New Rectangle(0, 0, Me.Width, Me.Height)
         ' 根据指定的画笔以及方框大小，绘画一个空的方框
-        e.Graphics.DrawRectangle(New Pen(Brushes.Red, penwidth), rect)
+        Dim framePen As New Pen(Brushes.Red, penwidth)
+        e.Graphics.DrawRectangle(framePen, rect)
+        framePen.Dispose()
         ' 设置字体为黑体
         Dim fnt As New Font("黑体", penwidth)
         ' 定义输出文字的方框大小
@@ -52,6 +54,7 @@ Public Class HelpForm
         Dim strRect As New Rectangle((Me.Width - strWidth) \ 2, (Me.Height - strHeight) \ 2, CType(Math.Truncate((strWidth * 1.2)), Integer), strHeight)
         ' 在rect方框中格式化输出信息
         e.Graphics.DrawString(msg, fnt, Brushes.Red, strRect)
+        fnt.Dispose()
     End Sub
 
 End Class
@@ -69,6 +72,13 @@ Public Class Commands
     ''' </summary>
     <CommandMethod("HELPME")> _
     Public Sub RequestHelp()
+        ' A HELPME while the window is still up frees the old window and timer and counts from zero again.
+        If _form IsNot Nothing Then
+            _form.Dispose()
+            _timer.Stop()
+            _timer.Dispose()
+            Interlocked.Exchange(_times, 0)
+        End If
         _form = New HelpForm()
         _form.Show()
 

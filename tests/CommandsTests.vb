@@ -68,5 +68,15 @@ Public Class CommandsTests
             Tick(commands)
         Next
         Assert.False(again.IsDisposed)
+
+        ' HELPME while the window is up frees it and its timer, and the new one counts from zero.
+        Dim oldTimer As Timer = CType(Field(commands, "_timer"), Timer)
+        Dim third As HelpForm = HelpMe(commands)
+        Assert.True(again.IsDisposed)
+        Assert.False(oldTimer.Enabled)
+        For n As Integer = 1 To 9
+            Tick(commands)
+        Next
+        Assert.False(third.IsDisposed)
     End Sub
 End Class
