@@ -13,7 +13,7 @@ Public Class HelpForm
     ''' Pen width is this percent of the form height, and the font size reuses it. A 1080-pixel
     ''' screen gives a 216-pixel pen and a 216-point font.
     ''' </summary>
-    Private Const bdrPrc As Integer = 20
+    Private Const borderPercent As Integer = 20
     Private Const msg As String = "救命！help！"
 
     Public Sub New()
@@ -37,7 +37,7 @@ Public Class HelpForm
 
     Private Sub HelpForm_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
         ' 设置画笔宽度
-        Dim penwidth As Integer = (Me.Height * bdrPrc \ 100)
+        Dim penwidth As Integer = (Me.Height * borderPercent \ 100)
         ' 定义方框大小
         Dim rect As New Rectangle(0, 0, Me.Width, Me.Height)
         ' 根据指定的画笔以及方框大小，绘画一个空的方框
