@@ -97,7 +97,7 @@ Public Class Commands
 
         ' Increment returns the new count, so the tenth tick (100 seconds after HELPME) closes the
         ' window, and ticks one to nine toggle it.
-        If Math.Max(Interlocked.Increment(_times), _times - 1) >= 10 Then
+        If Interlocked.Increment(_times) >= 10 Then
             ' 如果_times获得的值大于等于10，停止计时器，回收窗体资源
             _form.Hide()
             _form.Dispose()
