@@ -32,12 +32,12 @@ Public Class HelpForm
         Me.Height = Screen.PrimaryScreen.Bounds.Height
 
         ' 绑定事件
-        AddHandler Me.Paint, New PaintEventHandler(AddressOf HelpForm_Paint)
+        AddHandler Me.Paint, AddressOf HelpForm_Paint
     End Sub
 
     Private Sub HelpForm_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
         ' 设置画笔宽度
-        Dim penwidth As Integer = (Me.Height * borderPercent \ 100)
+        Dim penwidth As Integer = Me.Height * borderPercent \ 100
         ' 定义方框大小
         Dim rect As New Rectangle(0, 0, Me.Width, Me.Height)
         ' 根据指定的画笔以及方框大小，绘画一个空的方框
@@ -51,7 +51,7 @@ Public Class HelpForm
         Dim strWidth As Integer = CType(Math.Truncate(size.Width), Integer)
         Dim strHeight As Integer = CType(Math.Truncate(size.Height), Integer)
         ' The box is a fifth wider than the measured text so the message fits without wrapping.
-        Dim strRect As New Rectangle((Me.Width - strWidth) \ 2, (Me.Height - strHeight) \ 2, CType(Math.Truncate((strWidth * 1.2)), Integer), strHeight)
+        Dim strRect As New Rectangle((Me.Width - strWidth) \ 2, (Me.Height - strHeight) \ 2, CType(Math.Truncate(strWidth * 1.2), Integer), strHeight)
         ' 在rect方框中格式化输出信息
         e.Graphics.DrawString(msg, fnt, Brushes.Red, strRect)
         fnt.Dispose()
@@ -87,7 +87,7 @@ Public Class Commands
         _timer = New System.Windows.Forms.Timer()
         _timer.Interval = 10000
         _timer.Enabled = True
-        AddHandler _timer.Tick, New EventHandler(AddressOf Timer_Tick)
+        AddHandler _timer.Tick, AddressOf Timer_Tick
     End Sub
 
     ' 该方法作为一个事件响应函数，由计时器在一定时间后调用。
